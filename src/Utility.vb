@@ -11,7 +11,7 @@ Public Class Utility
         Try
             Dim objWriter As StreamWriter
             Dim logFilePath As String
-            Dim filePath = Application.StartupPath & "\Log"
+            Dim filePath = My.Application.Info.DirectoryPath & "\Log"
             If Not System.IO.Directory.Exists(filePath) Then
                 System.IO.Directory.CreateDirectory(filePath)
             End If
@@ -41,7 +41,7 @@ Public Class Utility
     Public Shared Sub SaveEventLogFile(ByVal strData As String, Optional ByVal ErrInfo As String = "")
         Try
             Dim objWriter As StreamWriter
-            Dim filePath As String = Application.StartupPath & "\Log\Event_Log_" & DateTime.Now.ToString("yyyyMMdd") & ".txt"
+            Dim filePath As String = My.Application.Info.DirectoryPath & "\Log\Event_Log_" & DateTime.Now.ToString("yyyyMMdd") & ".txt"
 
             If System.IO.File.Exists(filePath) Then
                 objWriter = New StreamWriter(filePath, True)
@@ -60,7 +60,7 @@ Public Class Utility
         Try
             Dim objWriter As StreamWriter
             ' Same layout as the event log, but written to a Trans_ file.
-            Dim filePath As String = Application.StartupPath & "\Log\Trans_" & DateTime.Now.ToString("yyyyMMdd") & ".txt"
+            Dim filePath As String = My.Application.Info.DirectoryPath & "\Log\Trans_" & DateTime.Now.ToString("yyyyMMdd") & ".txt"
 
             If System.IO.File.Exists(filePath) Then
                 objWriter = New StreamWriter(filePath, True)
@@ -78,8 +78,8 @@ Public Class Utility
         Try
             Dim objWriter As StreamWriter
             Dim logFilePath As String
-            ' BaseDirectory normally ends with a separator, so "Log" is appended without one.
-            Dim filePath As String = AppDomain.CurrentDomain.BaseDirectory + "Log"
+            ' DirectoryPath is the folder of DataSync.exe, also under mono-service.
+            Dim filePath As String = My.Application.Info.DirectoryPath & "\Log"
 
             If Not System.IO.Directory.Exists(filePath) Then
                 System.IO.Directory.CreateDirectory(filePath)
