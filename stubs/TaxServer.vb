@@ -44,7 +44,7 @@ Public Class TaxServer
             Dim reply As Object
             Select Case context.Request.Url.AbsolutePath
                 Case "/connect/token"
-                    reply = Token(context.Response, Web.HttpUtility.ParseQueryString(body))
+                    reply = Token(context.Response, body)
                 Case "/api/v1.0/documentsubmissions/"
                     reply = Submit(context.Response, context.Request.Headers("Authorization"), body)
                 Case Else
@@ -58,7 +58,13 @@ Public Class TaxServer
         End While
     End Sub
 
-    Private Function Token(response As HttpListenerResponse, form As Specialized.NameValueCollection) As Object
+    Private Function Token(response As HttpListenerResponse, body As String) As Object
+        ' The form is read by hand: loading System.Web here would upset the WCF client's
+        ' configuration when the tests host this stand-in in the service's process.
+        Dim form As New Specialized.NameValueCollection
+        For Each pair In body.Split("&"c).Select(Function(field) field.Split("="c))
+            form(pair(0)) = Uri.UnescapeDataString(pair.Last().Replace("+", " "))
+        Next
         If form("client_id") <> _clientId OrElse form("client_secret") <> _clientSecret OrElse form("grant_type") <> "client_credentials" Then
             response.StatusCode = 400
             Return New With {.error = "invalid_client"}
