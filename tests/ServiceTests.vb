@@ -4,6 +4,17 @@ Imports System.IO
 
 Public Class ServiceTests
 
+    ''' <summary>The folder of DataSync.exe, where the service writes its Log folder.</summary>
+    Friend Shared ReadOnly Folder As String = Path.GetDirectoryName(GetType(Service1).Assembly.Location)
+
+    ''' <summary>What the action appends to today's log file of that name.</summary>
+    Friend Shared Function LogAdded(ByVal name As String, ByVal action As Action) As String
+        Dim logFile = Path.Combine(Folder, "Log", name.Replace("yyyyMMdd", DateTime.Now.ToString("yyyyMMdd")))
+        Dim before = If(File.Exists(logFile), File.ReadAllText(logFile).Length, 0)
+        action()
+        Return If(File.Exists(logFile), File.ReadAllText(logFile).Substring(before), "")
+    End Function
+
     Private Class StartableService
         Inherits Service1
         Public Sub StartThenStop()
@@ -14,10 +25,7 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub StartAndStopAreLoggedBesideTheAssembly()
-        Dim logFile = Path.Combine(Path.GetDirectoryName(GetType(Service1).Assembly.Location), "Log", "Event_Log_" & DateTime.Now.ToString("yyyyMMdd") & ".txt")
-        Dim before = If(File.Exists(logFile), File.ReadAllText(logFile).Length, 0)
-        Call New StartableService().StartThenStop()
-        Dim added = File.ReadAllText(logFile).Substring(before)
+        Dim added = LogAdded("Event_Log_yyyyMMdd.txt", Sub() Call New StartableService().StartThenStop())
         Assert.Contains(" : Services Start", added)
         Assert.Contains(" : Services Stop", added)
     End Sub
