@@ -196,7 +196,7 @@ Public Class Service1
                     .PartyIdentification = {New PartyIdentification With {.ID = {New ID With {.P__P = GetValue(dr, "DeliveryTIN"), .schemeID = "TIN"}}.ToList()}}.ToList()}}.ToList(),
                 .Shipment = {New Shipment With {
                     .ID = {New eInvoice.Invoice_Initial_ID.ID With {.P__P = GetValue(dr, "ShipmentNo")}}.ToList(),
-                    .FreightAllowanceCharge = {New FreightAllowanceCharge With {.ChargeIndicator = {New ChargeIndicator With {.P__P = True}}.ToList(), .AllowanceChargeReason = {New AllowanceChargeReason With {.P__P = GetValue(dr, "FreightReason")}}.ToList(), .Amount = {New Amount With {.P__P = CInt(Val(GetValue(dr, "FreightAmount"))), .currencyID = strCurrency}}.ToList()}}.ToList()}}.ToList()}}.ToList()
+                    .FreightAllowanceCharge = {New FreightAllowanceCharge With {.ChargeIndicator = {New ChargeIndicator With {.P__P = True}}.ToList(), .AllowanceChargeReason = {New AllowanceChargeReason With {.P__P = GetValue(dr, "FreightReason")}}.ToList(), .Amount = {New Amount With {.P__P = Val(GetValue(dr, "FreightAmount")), .currencyID = strCurrency}}.ToList()}}.ToList()}}.ToList()}}.ToList()
         End If
         If GetValue(dr, "PaymentMeansCode") <> "" Then
             oInvoice.PaymentMeans = {New PaymentMeans With {.PaymentMeansCode = {New PaymentMeansCode With {.P__P = GetValue(dr, "PaymentMeansCode")}}.ToList(), .PayeeFinancialAccount = {New PayeeFinancialAccount With {.ID = {New eInvoice.Invoice_Initial_ID.ID With {.P__P = GetValue(dr, "PayeeAccountNo")}}.ToList()}}.ToList()}}.ToList()
@@ -210,7 +210,7 @@ Public Class Service1
         ' A discount is an allowance (ChargeIndicator False), a charge is True.
         For Each strKind In {"Discount", "Charge"}.Where(Function(kind) GetValue(dr, kind & "Reason") <> "")
             If oInvoice.AllowanceCharge Is Nothing Then oInvoice.AllowanceCharge = New List(Of eInvoice.Invoice_header_AllowanceCharge.AllowanceCharge)
-            oInvoice.AllowanceCharge.Add(New eInvoice.Invoice_header_AllowanceCharge.AllowanceCharge With {.ChargeIndicator = {New ChargeIndicator With {.P__P = (strKind = "Charge")}}.ToList(), .AllowanceChargeReason = {New AllowanceChargeReason With {.P__P = GetValue(dr, strKind & "Reason")}}.ToList(), .Amount = {New Amount With {.P__P = CInt(Val(GetValue(dr, strKind & "Amount"))), .currencyID = strCurrency}}.ToList()})
+            oInvoice.AllowanceCharge.Add(New eInvoice.Invoice_header_AllowanceCharge.AllowanceCharge With {.ChargeIndicator = {New ChargeIndicator With {.P__P = (strKind = "Charge")}}.ToList(), .AllowanceChargeReason = {New AllowanceChargeReason With {.P__P = GetValue(dr, strKind & "Reason")}}.ToList(), .Amount = {New Amount With {.P__P = Val(GetValue(dr, strKind & "Amount")), .currencyID = strCurrency}}.ToList()})
         Next
 
         For Each drLine In lines
@@ -225,10 +225,10 @@ Public Class Service1
                         .TaxAmount = {New TaxAmount With {.P__P = Val(GetValue(drLine, "TaxAmount")), .currencyID = strCurrency}}.ToList(),
                         .TaxCategory = {New TaxCategory With {.ID = {New eInvoice.Invoice_Initial_ID.ID With {.P__P = GetValue(drLine, "TaxType")}}.ToList(), .Percent = {New Percent With {.P__P = Val(GetValue(drLine, "TaxRate"))}}.ToList(), .TaxExemptionReason = {New TaxExemptionReason With {.P__P = GetValue(drLine, "ExemptionReason")}}.ToList()}}.ToList()}}.ToList()}}.ToList(),
                 .Item = {New Item With {.CommodityClassification = {New CommodityClassification With {.ItemClassificationCode = {New ItemClassificationCode With {.P__P = GetValue(drLine, "ClassificationCode")}}.ToList()}}.ToList(), .Description = {New Description With {.P__P = GetValue(drLine, "Description")}}.ToList(), .OriginCountry = {New OriginCountry With {.IdentificationCode = {New eInvoice.InvoiceLine_ItemSub.IdentificationCode With {.P__P = GetValue(drLine, "OriginCountry")}}.ToList()}}.ToList()}}.ToList(),
-                .Price = {New Price With {.PriceAmount = {New PriceAmount With {.P__P = CInt(Val(GetValue(drLine, "UnitPrice"))), .currencyID = strCurrency}}.ToList()}}.ToList(),
-                .ItemPriceExtension = {New ItemPriceExtension With {.Amount = {New Amount With {.P__P = CInt(Val(GetValue(drLine, "LineAmount"))), .currencyID = strCurrency}}.ToList()}}.ToList()}
+                .Price = {New Price With {.PriceAmount = {New PriceAmount With {.P__P = Val(GetValue(drLine, "UnitPrice")), .currencyID = strCurrency}}.ToList()}}.ToList(),
+                .ItemPriceExtension = {New ItemPriceExtension With {.Amount = {New Amount With {.P__P = Val(GetValue(drLine, "LineAmount")), .currencyID = strCurrency}}.ToList()}}.ToList()}
             If GetValue(drLine, "DiscountReason") <> "" Then
-                oLine.AllowanceCharge = {New AllowanceCharge With {.ChargeIndicator = {New ChargeIndicator With {.P__P = False}}.ToList(), .AllowanceChargeReason = {New AllowanceChargeReason With {.P__P = GetValue(drLine, "DiscountReason")}}.ToList(), .MultiplierFactorNumeric = {New MultiplierFactorNumeric With {.P__P = Val(GetValue(drLine, "DiscountRate"))}}.ToList(), .Amount = {New Amount With {.P__P = CInt(Val(GetValue(drLine, "DiscountAmount"))), .currencyID = strCurrency}}.ToList()}}.ToList()
+                oLine.AllowanceCharge = {New AllowanceCharge With {.ChargeIndicator = {New ChargeIndicator With {.P__P = False}}.ToList(), .AllowanceChargeReason = {New AllowanceChargeReason With {.P__P = GetValue(drLine, "DiscountReason")}}.ToList(), .MultiplierFactorNumeric = {New MultiplierFactorNumeric With {.P__P = Val(GetValue(drLine, "DiscountRate"))}}.ToList(), .Amount = {New Amount With {.P__P = Val(GetValue(drLine, "DiscountAmount")), .currencyID = strCurrency}}.ToList()}}.ToList()
             End If
             oInvoice.InvoiceLine.Add(oLine)
         Next

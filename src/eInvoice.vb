@@ -62,11 +62,10 @@ Public Class eInvoice
         End Class
         Public Class Amount
             ''' <summary>
-            ''' This is a whole number, unlike the Double totals. Header, freight, line and
-            ''' price-extension amounts all share this type. A fractional JSON value cannot be read
-            ''' into it, and a missing one leaves 0.
+            ''' A Double, like the totals. Header, freight, line and price-extension amounts all
+            ''' share this type. A missing value leaves 0.
             ''' </summary>
-            Public Property P__P As Integer
+            Public Property P__P As Double
             Public Property currencyID As String
         End Class
         Public Class ChargeIndicator
@@ -326,9 +325,9 @@ Public Class eInvoice
         End Class
         Public Class PriceAmount
             ''' <summary>
-            ''' Prices are whole numbers as well.
+            ''' Prices are Doubles as well.
             ''' </summary>
-            Public Property P__P As Integer
+            Public Property P__P As Double
             Public Property currencyID As String
         End Class
         Public Class RegistrationName

@@ -41,6 +41,8 @@ Public Class SyncTests
             Assert.Equal("urn:oasis:names:specification:ubl:schema:xsd:Invoice-2", CStr(document("_D")))
             Assert.Equal("01", CStr(document.SelectToken("Invoice[0].InvoiceTypeCode[0]._")))
             Assert.Equal({1000.0, 500.5}, document.SelectTokens("Invoice[0].InvoiceLine[*].LineExtensionAmount[0]._").Select(Function(amount) CDbl(amount)))
+            Assert.Equal({500.0, 500.5}, document.SelectTokens("Invoice[0].InvoiceLine[*].Price[0].PriceAmount[0]._").Select(Function(amount) CDbl(amount)))
+            Assert.Equal({1000.0, 500.5}, document.SelectTokens("Invoice[0].InvoiceLine[*].ItemPriceExtension[0].Amount[0]._").Select(Function(amount) CDbl(amount)))
         End Using
     End Sub
 
