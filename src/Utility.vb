@@ -35,12 +35,15 @@ Public Class Utility
         End Try
     End Sub
     ''' <summary>
-    ''' Writes to Log\Event_Log_yyyyMMdd.txt without creating the Log folder and without a blank
+    ''' Writes to Log\Event_Log_yyyyMMdd.txt, creating the Log folder if needed, without a blank
     ''' line between entries.
     ''' </summary>
     Public Shared Sub SaveEventLogFile(ByVal strData As String, Optional ByVal ErrInfo As String = "")
         Try
             Dim objWriter As StreamWriter
+            If Not System.IO.Directory.Exists(My.Application.Info.DirectoryPath & "\Log") Then
+                System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath & "\Log")
+            End If
             Dim filePath As String = My.Application.Info.DirectoryPath & "\Log\Event_Log_" & DateTime.Now.ToString("yyyyMMdd") & ".txt"
 
             If System.IO.File.Exists(filePath) Then
