@@ -216,7 +216,7 @@ Public Class Service1
         For Each drLine In lines
             Dim oLine As New InvoiceLine With {
                 .ID = {New eInvoice.Invoice_Initial_ID.ID With {.P__P = GetValue(drLine, "LineNo")}}.ToList(),
-                .InvoicedQuantity = {New InvoicedQuantity With {.P__P = CInt(Val(GetValue(drLine, "Quantity"))), .unitCode = GetValue(drLine, "UnitCode")}}.ToList(),
+                .InvoicedQuantity = {New InvoicedQuantity With {.P__P = Val(GetValue(drLine, "Quantity")), .unitCode = GetValue(drLine, "UnitCode")}}.ToList(),
                 .LineExtensionAmount = {New LineExtensionAmount With {.P__P = Val(GetValue(drLine, "LineAmount")), .currencyID = strCurrency}}.ToList(),
                 .TaxTotal = {New eInvoice.TaxTotal_Item.TaxTotal With {
                     .TaxAmount = {New TaxAmount With {.P__P = Val(GetValue(drLine, "TaxAmount")), .currencyID = strCurrency}}.ToList(),

@@ -181,10 +181,9 @@ Public Class eInvoice
         End Class
         Public Class InvoicedQuantity
             ''' <summary>
-            ''' Quantities are whole numbers. Fractional quantities cannot be expressed in this
-            ''' type.
+            ''' Quantities are Doubles, so a fractional quantity such as 2.5 KGM is kept.
             ''' </summary>
-            Public Property P__P As Integer
+            Public Property P__P As Double
             Public Property unitCode As String
         End Class
         Public Class InvoiceLine

@@ -43,6 +43,7 @@ Public Class SyncTests
             Assert.Equal({1000.0, 500.5}, document.SelectTokens("Invoice[0].InvoiceLine[*].LineExtensionAmount[0]._").Select(Function(amount) CDbl(amount)))
             Assert.Equal({500.0, 500.5}, document.SelectTokens("Invoice[0].InvoiceLine[*].Price[0].PriceAmount[0]._").Select(Function(amount) CDbl(amount)))
             Assert.Equal({1000.0, 500.5}, document.SelectTokens("Invoice[0].InvoiceLine[*].ItemPriceExtension[0].Amount[0]._").Select(Function(amount) CDbl(amount)))
+            Assert.Equal(2.5, CDbl(JObject.Parse(tax.Accepted("INV-1002")).SelectToken("Invoice[0].InvoiceLine[0].InvoicedQuantity[0]._")))
         End Using
     End Sub
 
