@@ -7,7 +7,6 @@ Public Class Utility
     ''' day gets its own file. Any failure is caught and not rethrown.
     ''' </summary>
     Public Shared Sub SaveErrorLogFile(ByVal strData As String, Optional ByVal ErrInfo As String = "")
-        Dim pMethodName As String = ""
         Try
             Dim objWriter As StreamWriter
             Dim logFilePath As String
@@ -59,7 +58,6 @@ Public Class Utility
         End Try
     End Sub
     Public Shared Sub SaveTransLogFile(ByVal strData As String, Optional ByVal ErrInfo As String = "")
-        Dim pMethodName As String = ""
         Try
             Dim objWriter As StreamWriter
             ' Same layout as the event log, but written to a Trans_ file.
@@ -88,15 +86,15 @@ Public Class Utility
                 System.IO.Directory.CreateDirectory(filePath)
             End If
 
-            logFilePath = filePath & Convert.ToString("\Action_" & DateTime.Now.ToString("yyyyMMdd") & ".Log")
+            logFilePath = filePath & "\Action_" & DateTime.Now.ToString("yyyyMMdd") & ".Log"
             If System.IO.File.Exists(logFilePath) Then
                 objWriter = New StreamWriter(logFilePath, True)
             Else
                 objWriter = New StreamWriter(logFilePath, False)
             End If
             ' Only the action log also echoes each entry to the console.
-            Console.WriteLine(DateTime.Now.ToString("dd/MM/yyyy") & "  " & DateTime.Now.ToString("hh:mm:ss tt") & Convert.ToString(" : ") & strData)
-            objWriter.WriteLine(DateTime.Now.ToString("dd/MM/yyyy") & "  " & DateTime.Now.ToString("hh:mm:ss tt") & Convert.ToString(" : ") & strData)
+            Console.WriteLine(DateTime.Now.ToString("dd/MM/yyyy") & "  " & DateTime.Now.ToString("hh:mm:ss tt") & " : " & strData)
+            objWriter.WriteLine(DateTime.Now.ToString("dd/MM/yyyy") & "  " & DateTime.Now.ToString("hh:mm:ss tt") & " : " & strData)
             objWriter.WriteLine()
             objWriter.Close()
         Catch ex As System.Exception
