@@ -342,7 +342,7 @@ Public Class eInvoice
             Public Property _B As String
             ''' <summary>
             ''' Inside DocumentInvoice, Invoice resolves to the nested DocumentInvoice.Invoice, not
-            ''' to the lookup class eInvoice.Invoice. Moving Root out of this class would change
+            ''' to the submission class eInvoice.Invoice. Moving Root out of this class would change
             ''' which type is meant.
             ''' </summary>
             Public Property Invoice As List(Of Invoice)
@@ -408,7 +408,7 @@ Public Class eInvoice
 
 #Region "Tra cứu thông tin hóa đơn"
     ''' <summary>
-    ''' This is the reply to a stored-invoice lookup. It is a separate type from
+    ''' This is the body of a document submission. It is a separate type from
     ''' DocumentInvoice.Invoice.
     ''' </summary>
     Public Class Invoice
@@ -417,8 +417,8 @@ Public Class eInvoice
             Public Property documentHash As String
             Public Property codeNumber As String
             ''' <summary>
-            ''' The document comes back as one string. It is not parsed into the DocumentInvoice
-            ''' types here.
+            ''' The document goes as one string. It is not parsed into the DocumentInvoice types
+            ''' here.
             ''' </summary>
             Public Property document As String
         End Class
