@@ -40,10 +40,11 @@ Public Class Utility
     Public Shared Sub SaveEventLogFile(ByVal strData As String, Optional ByVal ErrInfo As String = "")
         Try
             Dim objWriter As StreamWriter
-            If Not System.IO.Directory.Exists(My.Application.Info.DirectoryPath & "\Log") Then
-                System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath & "\Log")
+            Dim logFolder As String = My.Application.Info.DirectoryPath & "\Log"
+            If Not System.IO.Directory.Exists(logFolder) Then
+                System.IO.Directory.CreateDirectory(logFolder)
             End If
-            Dim filePath As String = My.Application.Info.DirectoryPath & "\Log\Event_Log_" & DateTime.Now.ToString("yyyyMMdd") & ".txt"
+            Dim filePath As String = logFolder & "\Event_Log_" & DateTime.Now.ToString("yyyyMMdd") & ".txt"
 
             If System.IO.File.Exists(filePath) Then
                 objWriter = New StreamWriter(filePath, True)
